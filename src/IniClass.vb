@@ -76,8 +76,9 @@ Public Class IniClass
     Public Sub GetDirIniFir()
         Dim DirAppFull As String = System.Environment.CommandLine()
         ' This drops everything up to ".exe" plus one more character, such as a closing quote. For
-        ' "C:\a\t.exe" D:\x it keeps "D:\x", so the first argument is used as the folder.
-        DirAppFull = Trim(Microsoft.VisualBasic.Right(DirAppFull, DirAppFull.Length - (InStr(DirAppFull, ".exe") + 4)))
+        ' "C:\a\t.exe" D:\x it keeps "D:\x", so the first argument is used as the folder; it keeps
+        ' "" when nothing follows ".exe".
+        DirAppFull = Trim(Mid(DirAppFull, InStr(DirAppFull, ".exe") + 5))
         'recuperer que Chemin 
         If DirAppFull = "" Or System.IO.Directory.Exists(DirAppFull) = False Then
             DirAppFull = System.IO.Directory.GetCurrentDirectory()

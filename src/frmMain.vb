@@ -292,8 +292,9 @@ Public Class frmMain
 
         ParamCmd = Environment.CommandLine
         ' Keeps what follows the first ".exe" plus one more character, the closing quote or the
-        ' space, then trims. For "C:\t\app.exe" D:\c\a.txt this leaves D:\c\a.txt.
-        ParamCmd = Trim(Microsoft.VisualBasic.Right(ParamCmd, ParamCmd.Length - (InStr(ParamCmd, ".exe") + 4)))
+        ' space, then trims. For "C:\t\app.exe" D:\c\a.txt this leaves D:\c\a.txt, and "" when
+        ' nothing follows ".exe".
+        ParamCmd = Trim(Mid(ParamCmd, InStr(ParamCmd, ".exe") + 5))
         LenCmd = ParamCmd.Length()
 
         ptr = InStr(ParamCmd, ".txt")
@@ -332,8 +333,8 @@ Public Class frmMain
                 NonWriteiniFile = False
             End If
 
-            ' Shows the last write time of the application folder, not of the executable.
-            Text = Text & "      Ver1.1 Updated : " & System.IO.File.GetLastWriteTime(System.Windows.Forms.Application.StartupPath)
+            ' Shows the last write time of the executable.
+            Text = Text & "      Ver1.1 Updated : " & System.IO.File.GetLastWriteTime(System.Windows.Forms.Application.ExecutablePath)
             Button1.Focus()
 
             GetIniSendCordFileName()
@@ -563,10 +564,10 @@ Public Class frmMain
 
                 End Select
 
-            Else
+            ElseIf e.Alt Then
 
-                ' Only KeyCode is tested, so the digits 1 to 5 move focus with or without Alt,
-                ' from any control except the combo box, including the ID text boxes.
+                ' Alt with the digits 1 to 5 moves focus from any control except the combo box;
+                ' a plain digit is left to the control, so IDs can be typed.
                 Select Case e.KeyCode
 
                     '###########################################################################'
@@ -723,11 +724,11 @@ Public Class frmMain
 
             Array.Resize(OutputReportData, USB_HID_SEND_DATA_MAX)    'Feature Reportデータ用バッファサイズを延長する
             '******************************************************************************************'
-            'ASCIIで62文字に"CR+LF"を加えて、index=0に、Feature Report ID = 1' を入れる。   '
+            'ASCIIで61文字に"CR+LF"を加えて、index=0に、Feature Report ID = 1' を入れる。   '
             '******************************************************************************************'
-            If (len > 62) Then
-                MessageBox.Show("**Error**１行の文字数が制限を超えています。(ASCIIで62文字以下)")
-                len = 62
+            If (len > 61) Then
+                MessageBox.Show("**Error**１行の文字数が制限を超えています。(ASCIIで61文字以下)")
+                len = 61
             End If
 
             ' Report layout: byte 0 is report ID 1, the text starts at byte 1, and CR and LF
