@@ -622,19 +622,16 @@ BOOLEAN HidD_FlushQueue(HANDLE h)
 /* ---------------------------------------------------------------- user32 */
 
 typedef struct { DWORD dbcc_size, dbcc_devicetype, dbcc_reserved; GUID dbcc_classguid; } DEV_BROADCAST_DEVICEINTERFACE;
-typedef struct { enum kind kind; HANDLE recipient; GUID class_guid; } notification;
-
+/* The registration is kept; no device arrives or leaves here, so no notice is ever sent. */
 HANDLE RegisterDeviceNotification(HANDLE recipient, const DEV_BROADCAST_DEVICEINTERFACE *filter, DWORD flags)
 {
-    notification *n;
-    (void)flags;
+    enum kind *n;
+    (void)recipient; (void)flags;
     if (filter->dbcc_size < sizeof *filter || filter->dbcc_devicetype != DBT_DEVTYP_DEVICEINTERFACE) {
         errno = ERROR_INVALID_DATA;
         return NULL;
     }
     n = malloc(sizeof *n);
-    n->kind = KIND_NOTIFICATION;
-    n->recipient = recipient;
-    n->class_guid = filter->dbcc_classguid;
+    *n = KIND_NOTIFICATION;
     return n;
 }
