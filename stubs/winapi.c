@@ -469,21 +469,13 @@ DWORD WaitForSingleObject(HANDLE h, DWORD milliseconds)
     return result;
 }
 
+/* The program closes its events here; Mono closes a SafeFileHandle by itself, without this call. */
 BOOL CloseHandle(HANDLE h)
 {
-    file **link;
-    if (object(h, KIND_EVENT)) {
-        ((event *)h)->kind = 0;
-        free(h);
-        return 1;
-    }
-    if (!object(h, KIND_FILE)) return fail(ERROR_INVALID_HANDLE);
-    pthread_mutex_lock(&lock);
-    for (link = &open_files; *link != h; link = &(*link)->next) {}
-    *link = ((file *)h)->next;
-    ((file *)h)->kind = 0;
-    pthread_mutex_unlock(&lock);
-    free(h);
+    event *e = object(h, KIND_EVENT);
+    if (!e) return fail(ERROR_INVALID_HANDLE);
+    e->kind = 0;
+    free(e);
     return 1;
 }
 
