@@ -291,6 +291,16 @@ static void *object(HANDLE h, enum kind kind)
     return h && h != INVALID_HANDLE_VALUE && *(enum kind *)h == kind ? h : NULL;
 }
 
+/* Frees an object of the given kind; false when h is not one. */
+static int release(HANDLE h, enum kind kind)
+{
+    enum kind *o = object(h, kind);
+    if (!o) return 0;
+    *o = 0;
+    free(o);
+    return 1;
+}
+
 static void set_event(HANDLE h)
 {
     event *e = object(h, KIND_EVENT);
@@ -472,11 +482,7 @@ DWORD WaitForSingleObject(HANDLE h, DWORD milliseconds)
 /* The program closes its events here; Mono closes a SafeFileHandle by itself, without this call. */
 BOOL CloseHandle(HANDLE h)
 {
-    event *e = object(h, KIND_EVENT);
-    if (!e) return fail(ERROR_INVALID_HANDLE);
-    e->kind = 0;
-    free(e);
-    return 1;
+    return release(h, KIND_EVENT) ? 1 : fail(ERROR_INVALID_HANDLE);
 }
 
 /* ---------------------------------------------------------------- setupapi */
@@ -529,11 +535,7 @@ BOOL SetupDiGetDeviceInterfaceDetail(HANDLE h, SP_DEVICE_INTERFACE_DATA *data,
 
 BOOL SetupDiDestroyDeviceInfoList(HANDLE h)
 {
-    info_set *set = object(h, KIND_INFO_SET);
-    if (!set) return fail(ERROR_INVALID_HANDLE);
-    set->kind = 0;
-    free(set);
-    return 1;
+    return release(h, KIND_INFO_SET) ? 1 : fail(ERROR_INVALID_HANDLE);
 }
 
 /* ---------------------------------------------------------------- hid */
@@ -573,11 +575,7 @@ BOOLEAN HidD_GetPreparsedData(HANDLE h, void **data)
 
 BOOLEAN HidD_FreePreparsedData(void *data)
 {
-    preparsed *p = object(data, KIND_PREPARSED);
-    if (!p) return (BOOLEAN)fail(ERROR_INVALID_PARAMETER);
-    p->kind = 0;
-    free(p);
-    return 1;
+    return release(data, KIND_PREPARSED) ? 1 : (BOOLEAN)fail(ERROR_INVALID_PARAMETER);
 }
 
 /* A vendor-defined top-level collection with one value of 63 bytes each way. */
