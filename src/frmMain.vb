@@ -162,6 +162,13 @@ Public Class frmMain
         Try
             MyDeviceDetected = False
 
+            ' Handles left from an earlier search are closed; the write handle is cleared so that
+            ' a search that opens none stops the send with the handle error.
+            If (hidHandle IsNot Nothing) Then hidHandle.Close()
+            If (readHandle IsNot Nothing) Then readHandle.Close()
+            If (writeHandle IsNot Nothing) Then writeHandle.Close()
+            writeHandle = Nothing
+
             GetVendorAndProductIDsFromTextBoxes(myVendorID, myProductID)
 
             Hid.HidD_GetHidGuid(hidGuid)
@@ -788,6 +795,7 @@ Public Class frmMain
     ''' Sends the file line by line. Returns True only when every line was sent and acknowledged.
     ''' </summary>
     Private Function SendKeyMouseCode(ByVal fileName As String) As Boolean
+        Dim sr As System.IO.StreamReader = Nothing
         Try
             Dim index As Integer
             Dim line As String
@@ -797,8 +805,6 @@ Public Class frmMain
             '***********************************'
             'ファイルの内容を行単位で読み込む。  '
             '***********************************'
-            Dim sr As System.IO.StreamReader
-
             sr = New System.IO.StreamReader(fileName)
 
             '***********************************'
@@ -853,6 +859,8 @@ Public Class frmMain
 
             SendKeyMouseCode = SendresultOk
         Catch ex As Exception
+            ' The file is closed before a failed line's exception is shown and rethrown.
+            If (sr IsNot Nothing) Then sr.Close()
             DisplayException(Name, ex)
             Throw
         End Try
