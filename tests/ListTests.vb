@@ -1,5 +1,5 @@
 ''' <summary>
-''' Jobs 3, 4, 5 and 8: the list of command files, and the keys of the window.
+''' The list of command files, and the keys of the window.
 ''' </summary>
 Public Class ListTests
 

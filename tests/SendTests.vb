@@ -1,6 +1,6 @@
 ''' <summary>
-''' Jobs 6, 7 and 9: sending a command file to the device, through the stand-in device, whose log
-''' shows each line that reached it.
+''' Sending a command file to the device, from the window and from the command line, through the
+''' stand-in device, whose log shows each line that reached it.
 ''' </summary>
 Public Class SendTests
     Implements IDisposable

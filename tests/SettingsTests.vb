@@ -1,6 +1,6 @@
 ''' <summary>
-''' Jobs 1, 2 and 11: the settings file read at the start and written on close, and the profile
-''' rules of the stand-in for kernel32 that they rest on.
+''' The settings file read at the start and written on close, the profile rules of the stand-in
+''' for kernel32 that they rest on, and the folders that IniClass shows.
 ''' </summary>
 Public Class SettingsTests
 
