@@ -899,7 +899,7 @@ Public Class frmMain
                 Dim callbackTimers As New CallBackTimers	'//wait
                 callbackTimers.WaitTimersSet()	'//wait set
 
-                MessageBox.Show("" & ChrW(&H25CB) & "送信が正常に終了しました。" & vbCrLf & "fileName = " & fileName)
+                MessageBox.Show("○送信が正常に終了しました。" & vbCrLf & "fileName = " & fileName)
                 callbackTimers.KillTimerFunc()
 
             Else            ' 失敗
