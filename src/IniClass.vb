@@ -43,13 +43,12 @@ Public Class IniClass
     Public Function GetINIValue(ByVal key As String, ByVal Section As  _
     String, ByVal ININame As String) As String
         Dim strTemp As String
-        Dim lLenStr As Long
         Dim iPosition As Integer
         Dim sbTemp As New StringBuilder
         ' Values longer than 255 characters come back cut short, because one character of the
         ' buffer is kept for the terminator.
         sbTemp.Capacity = 256
-        lLenStr = GetPrivateProfileString(Section, key, "ERROR", sbTemp,  _
+        GetPrivateProfileString(Section, key, "ERROR", sbTemp,  _
         sbTemp.Capacity, ININame)
         ' A missing key returns the "ERROR" default, which is mapped to "". A stored value whose
         ' only "ERROR" is at its start is also returned as "".
@@ -65,11 +64,9 @@ Public Class IniClass
     Public Function SetINIValue(ByVal Value As String, ByVal key As  _
     String, ByVal Section As String, ByVal ININame As String) As  _
     Boolean
-        Dim lLenStr As Long
-        lLenStr = WritePrivateProfileString(Section, key, Value,  _
-        ININame)
         ' A nonzero result from WritePrivateProfileString becomes True, and zero becomes False.
-        Return lLenStr
+        Return WritePrivateProfileString(Section, key, Value,  _
+        ININame)
     End Function
 
 
