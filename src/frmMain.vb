@@ -90,7 +90,7 @@ Public Class frmMain
     Dim MyDeviceManagement As New DeviceManagement
     Dim readHandle As SafeFileHandle
     Dim MyHid As New Hid
-    Dim txtInputReportBufferSize As String
+    Dim inputReportBufferSize As String
     Friend FrmMy As frmMain
     Dim NonWriteiniFile As Boolean
 
@@ -136,7 +136,7 @@ Public Class frmMain
 
         Try
             MyHid.GetNumberOfInputBuffers(hidHandle, numberOf_inputBuffers)
-            txtInputReportBufferSize = numberOf_inputBuffers
+            inputReportBufferSize = numberOf_inputBuffers
         Catch ex As Exception
             DisplayException(Name, ex)
             Throw
