@@ -360,7 +360,6 @@ Public Class frmMain
         Dim cIndex As Integer
         Dim cName As String
         Dim cNum As Integer
-        Dim cbFirstSet As Boolean = False
 
         '########### Iniファイル読込み          ##########'
         '/////////////////////////////////////////////////////////////
@@ -382,7 +381,6 @@ Public Class frmMain
             End If
 
             Me.ComboBox1.Items.Add(cName)
-            cbFirstSet = True
 
             cNum = cNum + 1
 
