@@ -94,18 +94,18 @@ Public Class IniClass
         Dim lpListPath As New StringBuilder(MAX_PATH)
         Dim lRet As Integer
         Dim DirAppStartUp As String
-        Dim popunt As String
+        Dim popupText As String
         lRet = SHGetSpecialFolderLocation(0, CSIDL_RECENT, lpList)
         lRet = SHGetPathFromIDList(lpList, lpListPath)
         DirAppStartUp = System.Windows.Forms.Application.StartupPath
-        popunt = "StartupPath => " + DirAppStartUp
-        MessageBox.Show(popunt)
+        popupText = "StartupPath => " + DirAppStartUp
+        MessageBox.Show(popupText)
         ' The path stays empty when the lookup fails, and then only the startup path is shown.
         If lpListPath.ToString <> "" Then
             'Position du Folder avec C:\WINDOWS\Recent
             Dim DirString As String = lpListPath.ToString
-            popunt = "FileNameUsedRecently => " + DirString
-            MessageBox.Show(popunt)
+            popupText = "FileNameUsedRecently => " + DirString
+            MessageBox.Show(popupText)
         End If
     End Sub
 
