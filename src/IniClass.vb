@@ -70,7 +70,7 @@ Public Class IniClass
     End Function
 
 
-    Public Sub GetDirIniFir()
+    Public Sub GetDirIniFile()
         Dim DirAppFull As String = System.Environment.CommandLine()
         ' This drops everything up to ".exe" plus one more character, such as a closing quote. For
         ' "C:\a\t.exe" D:\x it keeps "D:\x", so the first argument is used as the folder; it keeps

@@ -365,7 +365,7 @@ Public Class frmMain
         '/////////////////////////////////////////////////////////////
         'Get the current working directory
 
-        IniObj.GetDirIniFir()
+        IniObj.GetDirIniFile()
 
         txtVendorID.Text = IniObj.GetINIValue("VendorID", "VENDOR_PRODUCT", IniObj.IniFullFileName)
         txtProductID.Text = IniObj.GetINIValue("ProductID", "VENDOR_PRODUCT", IniObj.IniFullFileName)
