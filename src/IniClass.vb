@@ -92,11 +92,10 @@ Public Class IniClass
     Public Sub FileNameUsedRecently()
         Dim lpList As Integer
         Dim lpListPath As New StringBuilder(MAX_PATH)
-        Dim lRet As Integer
         Dim DirAppStartUp As String
         Dim popupText As String
-        lRet = SHGetSpecialFolderLocation(0, CSIDL_RECENT, lpList)
-        lRet = SHGetPathFromIDList(lpList, lpListPath)
+        SHGetSpecialFolderLocation(0, CSIDL_RECENT, lpList)
+        SHGetPathFromIDList(lpList, lpListPath)
         DirAppStartUp = System.Windows.Forms.Application.StartupPath
         popupText = "StartupPath => " + DirAppStartUp
         MessageBox.Show(popupText)
